@@ -31,16 +31,21 @@ Public Module Servidor
         End Using
         Dim oyente As New TcpListener(IPAddress.Loopback, puerto)
         oyente.Start()
-        Dim aceptar As New Thread(Sub()
-                                      Do
-                                          Dim cliente As TcpClient = oyente.AcceptTcpClient()
-                                          Dim hilo As New Thread(Sub() Atender(cliente)) With {.IsBackground = True}
-                                          hilo.Start()
-                                      Loop
-                                  End Sub) With {.IsBackground = True}
-        aceptar.Start()
+        Iniciar(Sub() Aceptar(oyente))
         Return CType(oyente.LocalEndpoint, IPEndPoint).Port
     End Function
+
+    Private Sub Iniciar(ByVal hilo As ThreadStart)
+        Dim fondo As New Thread(hilo) With {.IsBackground = True}
+        fondo.Start()
+    End Sub
+
+    Private Sub Aceptar(ByVal oyente As TcpListener)
+        Do
+            Dim cliente As TcpClient = oyente.AcceptTcpClient()
+            Iniciar(Sub() Atender(cliente))
+        Loop
+    End Sub
 
     Private Sub Atender(ByVal cliente As TcpClient)
         Using cliente

@@ -31,11 +31,11 @@ Public Module Servidor
         End Using
         Dim oyente As New TcpListener(IPAddress.Loopback, puerto)
         oyente.Start()
-        Iniciar(Sub() Aceptar(oyente))
+        EnFondo(Sub() Aceptar(oyente))
         Return CType(oyente.LocalEndpoint, IPEndPoint).Port
     End Function
 
-    Private Sub Iniciar(ByVal hilo As ThreadStart)
+    Private Sub EnFondo(ByVal hilo As ThreadStart)
         Dim fondo As New Thread(hilo) With {.IsBackground = True}
         fondo.Start()
     End Sub
@@ -43,7 +43,7 @@ Public Module Servidor
     Private Sub Aceptar(ByVal oyente As TcpListener)
         Do
             Dim cliente As TcpClient = oyente.AcceptTcpClient()
-            Iniciar(Sub() Atender(cliente))
+            EnFondo(Sub() Atender(cliente))
         Loop
     End Sub
 
@@ -159,7 +159,6 @@ Public Module Servidor
                 End Using
             End SyncLock
         Catch ex As SqliteException
-            w.Seek(0, SeekOrigin.Begin)
             w.BaseStream.SetLength(0)
             w.Write(CByte(&HAA))
             w.Write(CShort(4 + 1 + 1 + 2 + 2 * ex.Message.Length + 1 + 2 * Nombre.Length + 1 + 4))

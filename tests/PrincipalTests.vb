@@ -8,6 +8,7 @@ Public Class PrincipalTests
     Private Shared ReadOnly puerto As Integer = SqlServer.Servidor.Iniciar(0)
     Private ReadOnly carpeta As String = Path.GetDirectoryName(GetType(Reporteador.Principal).Assembly.Location)
     Private ReadOnly reportes As String = Path.Combine(carpeta, "ReportFiles")
+    Private ReadOnly ini As New Reporteador.IniReader(Path.Combine(carpeta, "Exportador.ini"))
 
     Private Sub EscribirIni(ByVal titulo As String, ByVal consulta As String)
         File.WriteAllLines(Path.Combine(carpeta, "Exportador.ini"), {"[REPORTE]", "Empresa=Aceros del Norte", "Usuario=jlopez",
@@ -25,7 +26,6 @@ Public Class PrincipalTests
     Public Sub MainWritesTheDefaultsAndNoReportWhenTituloAndConsultaAreEmpty()
         EscribirIni("", "")
         EjecutarMain()
-        Dim ini As New Reporteador.IniReader(Path.Combine(carpeta, "Exportador.ini"))
         Assert.Equal("Reporte Scaii", ini.ReadString("REPORTE", "Titulo"))
         Assert.Equal("select * from spartes", ini.ReadString("REPORTE", "Consulta"))
         Assert.False(Directory.Exists(reportes))
@@ -55,7 +55,7 @@ Public Class PrincipalTests
     Public Sub MainWritesTheDefaultTituloAndExportsUnderItWhenOnlyTituloIsEmpty()
         EscribirIni("", "select 1 as Uno")
         EjecutarMain()
-        Assert.Equal("Reporte Scaii", New Reporteador.IniReader(Path.Combine(carpeta, "Exportador.ini")).ReadString("REPORTE", "Titulo"))
+        Assert.Equal("Reporte Scaii", ini.ReadString("REPORTE", "Titulo"))
         Assert.Contains(">1&nbsp;</td>", File.ReadAllText(Path.Combine(reportes, "Reporte Scaii.xls")))
     End Sub
 End Class

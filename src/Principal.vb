@@ -110,12 +110,12 @@ Public Class Principal
                 htmlInsert("  <tr >")
                 htmlInsert("    <td ></td>")
                 For Each pm As DataColumn In Cabecera.Columns
-                    htmlInsert(String.Format("   <td {1} {2} {3}>{0}&nbsp;</td> ", fila(pm.ColumnName), Estilo, Estilo1, Estilo2))
+                    htmlInsert(String.Format("   <td {1} {2} {3}>{0}&nbsp;</td> ", Net.WebUtility.HtmlEncode(fila(pm.ColumnName).ToString()), Estilo, Estilo1, Estilo2))
                 Next
+                htmlInsert("      </tr> ")
                 count += 1
             Next
 
-            htmlInsert("      </tr> ")
             htmlInsert("  </table>")
             htmlInsert("</p>")
             htmlInsert(" </body>")
@@ -129,6 +129,7 @@ Public Class Principal
         Catch ex As Exception
             MsgBox(ex.Message.ToString, MsgBoxStyle.Critical)
         Finally
+            If writeFile IsNot Nothing Then writeFile.Close()
             writeFile = Nothing
         End Try
     End Sub
@@ -141,7 +142,7 @@ Public Class Principal
             writeFile.Flush()
         Catch ex As System.IO.IOException
             MsgBox(ex.ToString)
-            Exit Sub
+            Throw
         End Try
     End Sub
 
@@ -151,7 +152,11 @@ Public Class Principal
         ' Checkdata writes default Titulo and Consulta values into the ini when they are empty. It
         ' returns False only when both were empty, so the next run finds the defaults.
         If Checkdata() = True Then
-            BuildReport(ConnectToData(connectionString))
+            Try
+                BuildReport(ConnectToData(connectionString))
+            Catch ex As Exception
+                MsgBox(ex.Message.ToString, MsgBoxStyle.Critical)
+            End Try
         Else
             MsgBox("El archivo RootAPP\SCAII.INI no cumple con los campos requeridos.", MsgBoxStyle.Critical)
         End If

@@ -16,8 +16,8 @@ Public Class PrincipalTests
         If Directory.Exists(reportes) Then Directory.Delete(reportes, True)
     End Sub
 
-    ' Each run ends in a message box (the settings check, or "Access denied" for opening the
-    ' report); with no display it throws this exception.
+    ' Each run ends in a message box (the settings check, a failed query, or "Access denied" for
+    ' opening the report); with no display it throws this exception.
     Private Sub EjecutarMain()
         Assert.Throws(Of TypeInitializationException)(Sub() Reporteador.Principal.Main())
     End Sub
@@ -49,6 +49,13 @@ Public Class PrincipalTests
             Assert.EndsWith(">" & valores(i) & "&nbsp;</td> ", celdas(i))
             Assert.Equal(i \ 2 <> 1, celdas(i).Contains("bgcolor=""#0099ff"""))
         Next
+    End Sub
+
+    <Fact>
+    Public Sub MainShowsTheErrorAndWritesNoReportWhenTheQueryFails()
+        EscribirIni("Ventas", "select * from noexiste")
+        EjecutarMain()
+        Assert.False(Directory.Exists(reportes))
     End Sub
 
     <Fact>

@@ -24,10 +24,8 @@ Public Class Principal
         Dim NombreArchivo As String
         Dim Estilo1 As String = String.Empty
         Dim Estilo2 As String = String.Empty
-        Dim Estilo3 As String = String.Empty
         Try
             Cabecera = ds.Tables("sConfiguracion")
-            Dim Dfila As Integer = 0
             If Directory.Exists(Get_APath() & Archivos) = False Then
                 Directory.CreateDirectory(Get_APath() & Archivos)
             End If
@@ -127,7 +125,7 @@ Public Class Principal
             Process.Start(NombreArchivo)
 
         Catch ex As Exception
-            MsgBox(ex.Message.ToString, MsgBoxStyle.Critical)
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         Finally
             If writeFile IsNot Nothing Then writeFile.Close()
             writeFile = Nothing
@@ -155,7 +153,7 @@ Public Class Principal
             Try
                 BuildReport(ConnectToData(connectionString))
             Catch ex As Exception
-                MsgBox(ex.Message.ToString, MsgBoxStyle.Critical)
+                MsgBox(ex.Message, MsgBoxStyle.Critical)
             End Try
         Else
             MsgBox("El archivo RootAPP\SCAII.INI no cumple con los campos requeridos.", MsgBoxStyle.Critical)
@@ -177,8 +175,7 @@ Public Class Principal
             connection.Open()
 
             'instancia el comando del sql.
-            Dim command As New SqlClient.SqlCommand
-            command = New SqlClient.SqlCommand(ini.ReadString("REPORTE", "Consulta", ""), connection)
+            Dim command As New SqlClient.SqlCommand(ini.ReadString("REPORTE", "Consulta", ""), connection)
             command.CommandType = CommandType.Text
             adapter.SelectCommand = command
 

@@ -234,7 +234,7 @@ Public Class Principal
 
 #Region "Eventos de los controles"
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport.Click
+    Private Sub btnExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport.Click
         Main()
         ' The form closes after Main returns, whether the report was built or an error was shown.
         Me.Close()

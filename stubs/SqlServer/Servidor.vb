@@ -17,7 +17,7 @@ Public Module Servidor
     Private baseDatos As SqliteConnection
 
     Sub Main(ByVal args As String())
-        Console.WriteLine("SQL Server stand-in on 127.0.0.1," & Iniciar(If(args.Length > 0, CInt(args(0)), 1433)))
+        Console.WriteLine(Nombre & " on 127.0.0.1," & Iniciar(If(args.Length > 0, CInt(args(0)), 1433)))
         Thread.Sleep(Timeout.Infinite)
     End Sub
 
